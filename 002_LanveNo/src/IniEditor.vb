@@ -52,7 +52,7 @@ Public Class IniEditor
         End Get
     End Property
 
-    Public Sub Setup(ByVal FileBody As String, ByVal FileName As String)
+    Public Sub Setup(ByVal FileBody As String, Optional ByVal FileName As String = "")
         ResizeHeaders(lvKeys)
 
         Dim strDefFile As String = Path.Combine(strDefsBasePath, FileName)
@@ -296,7 +296,7 @@ Public Class IniEditor
                 End If
             ' With no listed values any constant is accepted. Otherwise the upper-cased value must
             ' be in Values.
-            Case KeyDef.DataType.Constant
+            Case KeyDef.DataType.Range
                 Dim blRes As Boolean = False
 
                 If Def.Values.Count > 0 Then
@@ -306,10 +306,10 @@ Public Class IniEditor
                 End If
 
                 Return (blRes)
-            Case KeyDef.DataType.IpAddress, KeyDef.DataType.IpAddressPort
+            Case KeyDef.DataType.IP_Address, KeyDef.DataType.IP_Mask
                 Return (CheckIpAddress(Value))
             ' Bounds are inclusive: with Min 1 and Max 10, "1" and "10" pass and "11" fails.
-            Case KeyDef.DataType.Number
+            Case KeyDef.DataType.Numeric
                 If IsNumeric(Value) Then
                     If Value >= Def.Min Then
                         If Value <= Def.Max Then

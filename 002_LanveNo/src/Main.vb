@@ -134,7 +134,7 @@ Public Class Main
 
             Case cmdDiscovery.Name
                 'Executes Discovery
-                objNaming.ConnectionType = Enum_ITF_ETHERNET_SOCKET_TYPE.ITF_ETHERNET_SOCKET_UDP
+                objNaming.ConnectionType = Enum_ITF_ETHERNET_SOCKET_TYPE.ITF_ETH_UDP
                 strIP = cmbNetworkInterface.Text
                 strDiscoveryProtocol = "/UDP"
                 ' Broadcast discovery from the selected local interface. Holding Ctrl passes True
@@ -150,7 +150,7 @@ Public Class Main
                 strIP = cmbNetworkInterface.Text
                 strDiscoveryProtocol = "/TCP (Single)"
 
-                objNaming.ConnectionType = Enum_ITF_ETHERNET_SOCKET_TYPE.ITF_ETHERNET_SOCKET_TCP
+                objNaming.ConnectionType = Enum_ITF_ETHERNET_SOCKET_TYPE.ITF_ETH_TCP
 
                 Dim ip As String = SimplifyAddress(txtDeviceIP.Text, ".")
                 If ip <> "0.0.0.0" Then
@@ -168,7 +168,7 @@ Public Class Main
                 strIP = cmbNetworkInterface.Text
                 strDiscoveryProtocol = "/UDP (Single)"
 
-                objNaming.ConnectionType = Enum_ITF_ETHERNET_SOCKET_TYPE.ITF_ETHERNET_SOCKET_UDP
+                objNaming.ConnectionType = Enum_ITF_ETHERNET_SOCKET_TYPE.ITF_ETH_UDP
 
                 Dim ip As String = SimplifyAddress(txtDeviceIP.Text, ".")
                 If ip <> "0.0.0.0" Then
@@ -223,6 +223,19 @@ Public Class Main
         panContainer_SizeChanged(sender, Nothing)
     End Sub
 
+    ''' <summary>
+    ''' Fits the split container to the client area and keeps objWinPos at the normal-state
+    ''' bounds, which SaveCFG writes. While STARTUP restores the saved bounds they are left alone.
+    ''' </summary>
+    Private Sub Main_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SizeChanged, MyBase.LocationChanged
+        panContainer.Bounds = New Rectangle(8, 8, Me.ClientSize.Width - 16, Me.ClientSize.Height - 16)
+        If Not blnBootup And Me.WindowState = FormWindowState.Normal Then objWinPos = Me.Bounds
+    End Sub
+
+    Private Sub Main_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles MyBase.FormClosing
+        SaveCFG(strFileConfiguration)
+    End Sub
+
     Private Sub cmbNetworkInterface_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbNetworkInterface.SelectedIndexChanged
         ' Selecting another interface restarts discovery, except during startup.
         If Not blnBootup Then BUTTON_HANDLER(cmdDiscovery, Nothing)
@@ -231,6 +244,55 @@ Public Class Main
 #End Region
 
 #Region "CFG"
+
+    ''' <summary>
+    ''' Creates the naming object, the settings and the list sorter, opens the settings file (or
+    ''' writes a new one with CreateCFG) and reads back the keys that SaveCFG writes. With no path
+    ''' the file lies beside the program.
+    ''' </summary>
+    Private Sub LoadCFG(ByVal Path As String)
+        objNaming = New Naming
+        objIni = New FileIni.IniManager
+        objNamingConfiguration = New ApplicationConfiguration
+        lvwColumnSorter = New ListViewColumnSorter
+        ' Column widths set here must not be copied back by lvDevices_ColumnWidthChanged.
+        blnBoot = True
+
+        If Len(Path) = 0 Then Path = System.IO.Path.Combine(Application.StartupPath, "LanveNo.cfg")
+        strFileConfiguration = Path
+
+        If Not objIni.Open(Path) Then
+            objWinPos = Me.Bounds
+            CreateCFG(Path)
+        End If
+
+        strIP = objIni.Get_Key("Network_Interface.Local_IP").Value
+        strLastDeviceMAC = objIni.Get_Key("Selection.Last_Device").Value
+        objWinPos = New Rectangle(objIni.Get_Key("Interface.X").Value, objIni.Get_Key("Interface.Y").Value,
+                                  objIni.Get_Key("Interface.Width").Value, objIni.Get_Key("Interface.Height").Value)
+
+        For I As Integer = LBound(objNamingConfiguration.DeviceListColumnsSize) To UBound(objNamingConfiguration.DeviceListColumnsSize)
+            objNamingConfiguration.DeviceListColumnsSize(I) = objIni.Get_Key("Interface.ColumnSize" & I).Value
+            If objNamingConfiguration.DeviceListColumnsSize(I) <> -1 Then lvDevices.Columns(I).Width = objNamingConfiguration.DeviceListColumnsSize(I)
+        Next
+
+        With objNamingConfiguration
+            .BlockWriteRetryes = objIni.Get_Key("Parameters.BlockWriteRetries").Value
+            .ChannelTimeout = objIni.Get_Key("Parameters.ChannelTimeout").Value
+            .DelayBetweenPackets = objIni.Get_Key("Parameters.DelayBetweenPackets").Value
+            .DevicePort = objIni.Get_Key("Parameters.DevicePort").Value
+            .MTUPacketSize = objIni.Get_Key("Parameters.MTUPacketSize").Value
+            .PCPort = objIni.Get_Key("Parameters.PCPort").Value
+            .SendLinkerTimeout = objIni.Get_Key("Parameters.SendLinkerTimeout").Value
+
+            objNaming.ChannelTimeout = .ChannelTimeout
+            objNaming.DevicePort = .DevicePort
+            objNaming.PCPort = .PCPort
+            objNaming.DelayBetweenPackets = .DelayBetweenPackets
+            objNaming.SendLinkerTimeout = .SendLinkerTimeout
+            intDiscoveryTimeout = .DiscoveryTimeout
+        End With
+    End Sub
 
     ''' <summary>
     ''' Adds every key with its section, then lets SaveCFG fill the current values. Column sizes

@@ -30,7 +30,7 @@ Public Class frmConfig
     Private Sub BUTTON_HANDLER(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOk.Click, cmdCancel.Click
 
         ' If any text cannot convert to its setting's type, the handler shows a message and skips
-        ' Hide, so the dialog stays open for correction.
+        ' Close, so the dialog stays open for correction.
         On Error GoTo err_handler
 
         Select Case sender.name
@@ -53,7 +53,7 @@ Public Class frmConfig
 
         End Select
 
-        Me.Hide()
+        Me.Close()
 
         Exit Sub
 

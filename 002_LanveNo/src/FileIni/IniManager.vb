@@ -113,6 +113,7 @@ Namespace FileIni
                 If Len(Path) = 0 Then Path = strIPath
                 If Len(Path) Then
                     Dim File As New System.IO.StreamWriter(_Path)
+                    File.NewLine = vbCrLf
                     For Each Key As IniKey In SortSections(colIParameters)
                         ' Section is rewritten in place with brackets, so keys keep "[X]" after
                         ' saving. An empty section is written as "[]".
