@@ -164,10 +164,10 @@ Public Class Naming
 
 #Region " Pointer Helpers "
 
-    Friend Function VarPtr(ByVal e As Object) As Integer
+    Friend Function VarPtr(ByVal e As Object) As IntPtr
         Dim gc As GCHandle
         gc = GCHandle.Alloc(e, GCHandleType.Pinned)
-        VarPtr = gc.AddrOfPinnedObject.ToInt32()
+        VarPtr = gc.AddrOfPinnedObject()
         gc.Free()
     End Function
 #End Region
@@ -1342,6 +1342,7 @@ Raising:
 
                         ' Update the Device.Info data structure
                         Device.Info = Info
+                        DeviceInfo(lngIndex) = Info
 
                         Return True
 
@@ -1761,23 +1762,23 @@ Raising:
             Marshal.Copy(Data, ptr, Marshal.UnsafeAddrOfPinnedArrayElement(ErrorList.Header.prgtime, 0), 12) : ptr += 12
 
             ' 68
-            ErrorList.Header.ErrorCount = Marshal.ReadInt32(Data, ptr) : ptr += 4
+            ErrorList.Header.ErrorCount = BitConverter.ToInt32(Data, ptr) : ptr += 4
             ' 72
-            ErrorList.Header.maxerrorevent = Marshal.ReadInt32(Data, ptr) : ptr += 4
+            ErrorList.Header.maxerrorevent = BitConverter.ToInt32(Data, ptr) : ptr += 4
             ' 76
-            ErrorList.Header.mssystemtimer = Marshal.ReadInt32(Data, ptr) : ptr += 4
+            ErrorList.Header.mssystemtimer = BitConverter.ToInt32(Data, ptr) : ptr += 4
             ' 80
-            ErrorList.Header.freemem = Marshal.ReadInt32(Data, ptr) : ptr += 4
+            ErrorList.Header.freemem = BitConverter.ToInt32(Data, ptr) : ptr += 4
             ' 84
-            ErrorList.Header.allocmem = Marshal.ReadInt32(Data, ptr) : ptr += 4
+            ErrorList.Header.allocmem = BitConverter.ToInt32(Data, ptr) : ptr += 4
             ' 88
-            ErrorList.Header.freestack = Marshal.ReadInt32(Data, ptr) : ptr += 4
+            ErrorList.Header.freestack = BitConverter.ToInt32(Data, ptr) : ptr += 4
             ' 92
-            ErrorList.Header.notused(0) = Marshal.ReadInt32(Data, ptr) : ptr += 4
+            ErrorList.Header.notused(0) = BitConverter.ToInt32(Data, ptr) : ptr += 4
             ' 96
-            ErrorList.Header.notused(1) = Marshal.ReadInt32(Data, ptr) : ptr += 4
+            ErrorList.Header.notused(1) = BitConverter.ToInt32(Data, ptr) : ptr += 4
             ' 100
-            ErrorList.Header.ListErrNumber = Marshal.ReadInt32(Data, ptr)
+            ErrorList.Header.ListErrNumber = BitConverter.ToInt32(Data, ptr)
 
             '-----------------------------------
 
@@ -1797,24 +1798,24 @@ Raising:
 
                 With ErrorList.Errors(i)
                     Marshal.Copy(Data, ptr, Marshal.UnsafeAddrOfPinnedArrayElement(.errormsg, 0), 64) : ptr += 64
-                    .errorcod = Marshal.ReadInt32(Data, ptr) : ptr += 4
+                    .errorcod = BitConverter.ToInt32(Data, ptr) : ptr += 4
                     ' 68 
                     Marshal.Copy(Data, ptr, Marshal.UnsafeAddrOfPinnedArrayElement(.errorfile, 0), 32) : ptr += 32
                     ' 100
-                    .errorfileline = Marshal.ReadInt32(Data, ptr) : ptr += 4
+                    .errorfileline = BitConverter.ToInt32(Data, ptr) : ptr += 4
                     ' 104
-                    .mssystemtimer = Marshal.ReadInt32(Data, ptr) : ptr += 4
+                    .mssystemtimer = BitConverter.ToInt32(Data, ptr) : ptr += 4
                     ' 108
-                    .freemem = Marshal.ReadInt32(Data, ptr) : ptr += 4
+                    .freemem = BitConverter.ToInt32(Data, ptr) : ptr += 4
                     ' 112
-                    .allocmem = Marshal.ReadInt32(Data, ptr) : ptr += 4
+                    .allocmem = BitConverter.ToInt32(Data, ptr) : ptr += 4
                     ' 116
-                    .freestack = Marshal.ReadInt32(Data, ptr) : ptr += 4
+                    .freestack = BitConverter.ToInt32(Data, ptr) : ptr += 4
                     ' 120
-                    .errorcod = Marshal.ReadInt32(Data, ptr) : ptr += 4
+                    .errorcod = BitConverter.ToInt32(Data, ptr) : ptr += 4
                     ' 124
-                    .notused(0) = Marshal.ReadInt32(Data, ptr) : ptr += 4
-                    .notused(1) = Marshal.ReadInt32(Data, ptr)
+                    .notused(0) = BitConverter.ToInt32(Data, ptr) : ptr += 4
+                    .notused(1) = BitConverter.ToInt32(Data, ptr)
                 End With
             Next i
 
@@ -2347,11 +2348,11 @@ ErrorHandler:
     End Function
 
     <System.Runtime.InteropServices.DllImport("Global_Interface.dll", SetLastError:=True, CharSet:=CharSet.Ansi, ExactSpelling:=True, CallingConvention:=CallingConvention.StdCall)> _
-    Private Shared Function itf_ethNamingSetParameter(ByVal chHandle As Integer, ByVal code As Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER, ByVal Value As Integer, ByVal Size As Integer) As Integer
+    Private Shared Function itf_ethNamingSetParameter(ByVal chHandle As Integer, ByVal code As Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER, ByVal Value As IntPtr, ByVal Size As Integer) As Integer
     End Function
 
     <System.Runtime.InteropServices.DllImport("Global_Interface.dll", SetLastError:=True, CharSet:=CharSet.Ansi, ExactSpelling:=True, CallingConvention:=CallingConvention.StdCall)> _
-    Private Shared Function itf_ethNamingGetParameter(ByVal chHandle As Integer, ByVal code As Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER, ByVal Value As Integer, ByVal Size As Integer) As Integer
+    Private Shared Function itf_ethNamingGetParameter(ByVal chHandle As Integer, ByVal code As Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER, ByVal Value As IntPtr, ByVal Size As Integer) As Integer
     End Function
 
     <System.Runtime.InteropServices.DllImport("Global_Interface.dll", SetLastError:=True, CharSet:=CharSet.Ansi, ExactSpelling:=True, CallingConvention:=CallingConvention.StdCall)> _

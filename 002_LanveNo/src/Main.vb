@@ -744,7 +744,7 @@ L0:
                             .Filter = "Ralvinex TSK File|*.tsk"
                             .ShowDialog()
                             If Len(.FileName) Then
-                                If Not objNaming.TSK_Read(.FileName, tmpdev) Then
+                                If objNaming.TSK_Read(.FileName, tmpdev) <> Enum_ITF_ERROR_CODE.ITF_OK Then
                                     MsgBox("Error while reading TSK file from device!", MsgBoxStyle.OkOnly)
                                 End If
                             End If
