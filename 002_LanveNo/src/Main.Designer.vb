@@ -597,7 +597,8 @@ Partial Class Main
         Me.cmdTimeRead.Name = "cmdTimeRead"
         Me.cmdTimeRead.Size = New System.Drawing.Size(104, 52)
         Me.cmdTimeRead.TabIndex = 19
-        Me.cmdTimeRead.Text = "DisableMulti"
+        Me.cmdTimeRead.Tag = "DisableMulti"
+        Me.cmdTimeRead.Text = "Time Read"
         Me.cmdTimeRead.UseVisualStyleBackColor = True
         '
         'cmdDateWrite
@@ -615,7 +616,8 @@ Partial Class Main
         Me.cmdDateRead.Name = "cmdDateRead"
         Me.cmdDateRead.Size = New System.Drawing.Size(104, 52)
         Me.cmdDateRead.TabIndex = 17
-        Me.cmdDateRead.Text = "DisableMulti"
+        Me.cmdDateRead.Tag = "DisableMulti"
+        Me.cmdDateRead.Text = "Date Read"
         Me.cmdDateRead.UseVisualStyleBackColor = True
         '
         'TabPage6
