@@ -1,0 +1,113 @@
+Imports System.IO
+Imports LanveNo
+
+''' <summary>
+''' The editor's key view: a device's device.ini shown through the shipped Defs/device.def, and the
+''' rules of Ini, IniDef and ValidateKeyValue under it.
+''' </summary>
+Public Class EditorTests
+
+    Private Const DeviceIni As String = "; Network settings" & vbCrLf & "[Network]" & vbCrLf & "IP = 127.0.0.11" & vbCrLf &
+        "NetMask = 255.255.255.0" & vbCrLf & "DHCP = 1" & vbCrLf & "NetBiosName = VISTA-01" & vbCrLf & "[Service]" & vbCrLf & "Port = 1003" & vbCrLf
+
+    Private Shared Function Definition(ByVal Type As KeyDef.DataType, ByVal Min As Double, ByVal Max As Double, ByVal ParamArray Values() As String) As KeyDef
+        Dim def As New KeyDef With {.Type = Type, .Min = Min, .Max = Max}
+        For Each value As String In Values
+            def.Values.Add(New DefValue With {.Value = value, .Description = value}, UCase(value))
+        Next
+        Return def
+    End Function
+
+    <Fact>
+    Public Sub Setup_ShowsTheKeysOfDeviceIniAndAnEditComesBackInBody()
+        Dim editor As New IniEditor
+        editor.Setup(DeviceIni, "device.def")
+
+        Assert.Equal(IniEditor.EditMode.Enhaced, editor.Mode)
+        Dim keys As ListView = editor.Controls.Find("lvKeys", True)(0)
+        Assert.Equal("Yes", keys.Items("DHCP").SubItems(1).Text)
+        Assert.Equal("127.0.0.11", keys.Items("IP").SubItems(1).Text)
+        Assert.Equal(5, keys.Items.Count)
+
+        Dim ip As IniKey = keys.Items("IP").Tag
+        Dim ipDef As KeyDef = ip.ParentIni.Defs.Keys("IP")
+        Assert.False(editor.ValidateKeyValue("300.1.1.1", ipDef))
+        Assert.True(editor.ValidateKeyValue("127.0.0.60", ipDef))
+        ip.Value = "127.0.0.60"
+        Assert.Equal(DeviceIni.Replace("IP = 127.0.0.11", "IP = 127.0.0.60"), editor.Body)
+
+        editor.Setup(DeviceIni, "missing.def")
+        Assert.Equal(IniEditor.EditMode.SimpleText, editor.Mode)
+        Assert.Equal(DeviceIni, editor.Body)
+    End Sub
+
+    <Fact>
+    Public Sub IniDecode_KeepsTheFirstOfARepeatedKeyAndSkipsComments()
+        Dim ini As New Ini
+        Assert.True(ini.Decode(New String() {"; IP = 1.1.1.1", "Top = 0", "[Network]", "IP = 127.0.0.11", "[Other]", "ip = 127.0.0.99", ""}))
+        Assert.Equal(2, ini.Keys.Count)
+        Dim ip As IniKey = ini.Keys("IP")
+        Assert.Equal("127.0.0.11", ip.Value)
+        Assert.Equal("[Network]", ip.Section)
+        Assert.Equal(3L, ip.Line)
+        Assert.Equal("", CType(ini.Keys("TOP"), IniKey).Section)
+
+        Assert.False(ini.Decode(New String() {"; only a comment", "[Empty]"}))
+    End Sub
+
+    <Fact>
+    Public Sub IniDefOpen_ReadsEachKeysProperties()
+        Dim path As String = System.IO.Path.GetTempFileName()
+        Try
+            File.WriteAllText(path, String.Join(vbCrLf, "TYPE = Numeric", "; comment", "[DHCP]", "DESCRIPTION = From DHCP", "TYPE = Range",
+                                                "VALUE = 0 ; No", "VALUE = auto", "", "[Port]", "TYPE = Numeric", "MIN = 1", "MAX = 65534",
+                                                "EDITABLE = False", "VISIBLE = False", "[Name]"))
+            Dim defs As New IniDef
+            Assert.True(defs.Open(path))
+            Assert.Equal(3, defs.Keys.Count)
+
+            Dim dhcp As KeyDef = defs.Keys("DHCP")
+            Assert.Equal("From DHCP", dhcp.Description)
+            Assert.Equal(KeyDef.DataType.Range, dhcp.Type)
+            Assert.Equal("No", CType(dhcp.Values("0"), DefValue).Description)
+            Assert.Equal("auto", CType(dhcp.Values("AUTO"), DefValue).Description)
+
+            Dim port As KeyDef = defs.Keys("PORT")
+            Assert.Equal(New Double() {1, 65534}, New Double() {port.Min, port.Max})
+            Assert.False(port.Editable)
+            Assert.False(port.Visible)
+
+            Dim name As KeyDef = defs.Keys("NAME")
+            Assert.Equal(KeyDef.DataType.String, name.Type)
+            Assert.True(name.Editable)
+            Assert.False(defs.Open(path & ".missing"))
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ValidateKeyValue_FollowsEachTypesRule()
+        Dim editor As New IniEditor
+        Assert.True(editor.ValidateKeyValue("42", Definition(KeyDef.DataType.String, 0, 0)))
+        Assert.False(editor.ValidateKeyValue("VISTA-01", Definition(KeyDef.DataType.String, 0, 0)))
+
+        Assert.True(editor.ValidateKeyValue("anything", Definition(KeyDef.DataType.Range, 0, 0)))
+        Assert.True(editor.ValidateKeyValue("yes", Definition(KeyDef.DataType.Range, 0, 0, "0", "Yes")))
+        Assert.False(editor.ValidateKeyValue("2", Definition(KeyDef.DataType.Range, 0, 0, "0", "Yes")))
+
+        Assert.True(editor.ValidateKeyValue("255.255.255.0", Definition(KeyDef.DataType.IP_Mask, 0, 0)))
+        Assert.False(editor.ValidateKeyValue("255.255.0", Definition(KeyDef.DataType.IP_Mask, 0, 0)))
+        Assert.False(editor.ValidateKeyValue("1.2.3.256", Definition(KeyDef.DataType.IP_Address, 0, 0)))
+
+        Dim port As KeyDef = Definition(KeyDef.DataType.Numeric, 1, 65534)
+        Assert.True(editor.ValidateKeyValue("1", port))
+        Assert.True(editor.ValidateKeyValue("65534", port))
+        Assert.False(editor.ValidateKeyValue("0", port))
+        Assert.False(editor.ValidateKeyValue("65535", port))
+        Assert.False(editor.ValidateKeyValue("port", port))
+
+        Assert.False(editor.ValidateKeyValue("/tmp", Definition(KeyDef.DataType.Path, 0, 0)))
+    End Sub
+
+End Class
