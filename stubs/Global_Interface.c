@@ -802,12 +802,14 @@ int itf_ethNamingAsynchWriteFileAsynch(int handle, int index, const char *name, 
     int code;
     const char *device = device_at(handle, index, &code);
     char path[PATH_MAX];
+    Channel *ch;
     if (!device)
         return code;
     if (!file_path(path, device, name) || !write_file(path, data, size))
         return ITF_ERROR;
-    finish(channel(handle), ITF_OK, NULL, 0);
-    channel(handle)->status.BytesToWrite = channel(handle)->status.BytesWritten = size;
+    ch = channel(handle);
+    finish(ch, ITF_OK, NULL, 0);
+    ch->status.BytesToWrite = ch->status.BytesWritten = size;
     return ITF_OK;
 }
 
