@@ -231,4 +231,21 @@ Public Class DeviceTests
         Assert.True(naming.CheckIfIpAreConnectable("10.1.2.3", "255.0.0.0", "10.9.9.9", "255.255.255.0"))
     End Sub
 
+    <Fact>
+    Public Sub RequestImage_ReadsTheImageOfTheDeviceAtItsIP()
+        Using devices As New TestDevices
+            Dim folder As String = devices.Add("a", "00:1A:2B:3C:4D:01", 1001, "Vista Controller", "127.0.0.11")
+            File.WriteAllText(Path.Combine(folder, "image"), "IMAGE DATA")
+            Dim naming As Naming = TestDevices.Discover()
+            ' Request_Image shows the channel's status in a message box; this closes it.
+            Dim closer As New Timer With {.Interval = 300, .Enabled = True}
+            AddHandler closer.Tick, Sub() Application.OpenForms.Cast(Of Form).ToList().ForEach(Sub(box) box.Close())
+
+            Dim image As String = ""
+            Assert.True(naming.Request_Image("", naming.Devices(1), image))
+            closer.Dispose()
+            Assert.Equal("IMAGE DATA", image.TrimEnd(ChrW(0)))
+        End Using
+    End Sub
+
 End Class
