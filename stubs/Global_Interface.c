@@ -298,6 +298,21 @@ static void device_time(const char *device, struct tm *local, int *ms)
     *ms = (int)(t % 1000);
 }
 
+static void fill_date(const struct tm *local, ITF_Date *date)
+{
+    date->dDay = local->tm_mday;
+    date->dMonth = local->tm_mon + 1;
+    date->dYear = local->tm_year + 1900;
+}
+
+static void fill_time(const struct tm *local, int ms, ITF_Time *time)
+{
+    time->tHour = local->tm_hour;
+    time->tMinute = local->tm_min;
+    time->tSecond = local->tm_sec;
+    time->tMillisecond = ms;
+}
+
 static void set_device_time(const char *device, struct tm *local, int ms)
 {
     local->tm_isdst = -1;
@@ -450,13 +465,8 @@ static Buffer device_info(const char *device)
         put_string(&b, PARAMETER_NETBIOSNAME, text);
 
     device_time(device, &local, &ms);
-    date.dDay = local.tm_mday;
-    date.dMonth = local.tm_mon + 1;
-    date.dYear = local.tm_year + 1900;
-    time.tHour = local.tm_hour;
-    time.tMinute = local.tm_min;
-    time.tSecond = local.tm_sec;
-    time.tMillisecond = ms;
+    fill_date(&local, &date);
+    fill_time(&local, ms, &time);
     put(&b, PARAMETER_DATE, &date, sizeof date);
     put(&b, PARAMETER_TIME, &time, sizeof time);
     put(&b, PARAMETER_END, NULL, 0);
@@ -651,9 +661,7 @@ int itf_ethNamingReadDate(int handle, int index, ITF_Date *date)
     if (!device)
         return code;
     device_time(device, &local, &ms);
-    date->dDay = local.tm_mday;
-    date->dMonth = local.tm_mon + 1;
-    date->dYear = local.tm_year + 1900;
+    fill_date(&local, date);
     return ITF_OK;
 }
 
@@ -680,10 +688,7 @@ int itf_ethNamingReadTime(int handle, int index, ITF_Time *time)
     if (!device)
         return code;
     device_time(device, &local, &ms);
-    time->tHour = local.tm_hour;
-    time->tMinute = local.tm_min;
-    time->tSecond = local.tm_sec;
-    time->tMillisecond = ms;
+    fill_time(&local, ms, time);
     return ITF_OK;
 }
 
