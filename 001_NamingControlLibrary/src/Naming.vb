@@ -298,21 +298,21 @@ ErrorHandler:
     End Property
 
     ' Communication: PC Port to which bind the UDP channel
-    Property [PCPort]() As Short
+    Property [PCPort]() As Integer
         Get
             Return Me.intPCPort
         End Get
-        Set(ByVal Value As Short)
+        Set(ByVal Value As Integer)
             Me.intPCPort = Value
         End Set
     End Property
 
     ' Communication: Remote Device Port
-    Property [DevicePort]() As Short
+    Property [DevicePort]() As Integer
         Get
             Return Me.intDevicePort
         End Get
-        Set(ByVal Value As Short)
+        Set(ByVal Value As Integer)
             Me.intDevicePort = Value
         End Set
     End Property
@@ -401,10 +401,10 @@ ErrorHandler:
     Private intConnectionType As Enum_ITF_ETHERNET_SOCKET_TYPE
 
     ' Communication: PC Port to which bind the UDP channel
-    Private intPCPort As Short
+    Private intPCPort As Integer
 
     ' Communication: Remote Device Port
-    Private intDevicePort As Short
+    Private intDevicePort As Integer
 
     ' Communication: Timeout value for STD i/o operations
     ' Used also as default for search devices to avoid NO device connected
@@ -2103,7 +2103,7 @@ ErrorHandler:
         End If
 
         Err.Clear()
-        SystemTimerToDate = CDate(CType(ds.wDay, String) + "/" + CType(ds.wMonth, String) + "/" + CType(ds.wYear, String) + " " + CType(ds.wHour, String) + ":" + CType(ds.wMinute, String) + ":" + CType(ds.wSecond, String))
+        SystemTimerToDate = New Date(ds.wYear, ds.wMonth, ds.wDay, ds.wHour, ds.wMinute, ds.wSecond)
 
         If Err.Number <> 0 Then
             Return CDate(CStr(1) + "/" + CStr(1) + "/" + CStr(1))

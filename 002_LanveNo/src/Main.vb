@@ -128,6 +128,8 @@ Public Class Main
                     objNaming.DevicePort = .DevicePort
                     objNaming.PCPort = .PCPort
                     objNaming.DelayBetweenPackets = .DelayBetweenPackets
+                    objNaming.SendLinkerTimeout = .SendLinkerTimeout
+                    intDiscoveryTimeout = .DiscoveryTimeout
                 End With
                 frmSettings.Dispose()
                 frmSettings = Nothing
@@ -576,7 +578,7 @@ L0:
                         ' completes.
                         If blnAbortMultiOperation Then Exit For
                         If Not objNaming.Reset_Device(dev) Then
-                            MsgBox("Error in resetting device " & tmpdev.IP & "!", MsgBoxStyle.OkCancel + MsgBoxStyle.Critical)
+                            MsgBox("Error in resetting device " & dev.IP & "!", MsgBoxStyle.OkCancel + MsgBoxStyle.Critical)
                             lngErrCount += 1
                         Else
                             ' Discovery runs once, after the last device and only if that last
@@ -587,7 +589,7 @@ L0:
                         RaiseEvent MultiOperationProgress("Shutting down device [" & dev.MacAddress & "]...", I)
                         If blnAbortMultiOperation Then Exit For
                         If Not objNaming.Shutdown_Device(dev) Then
-                            MsgBox("Error in shutting down device " & tmpdev.IP & "!", MsgBoxStyle.OkCancel + MsgBoxStyle.Critical)
+                            MsgBox("Error in shutting down device " & dev.IP & "!", MsgBoxStyle.OkCancel + MsgBoxStyle.Critical)
                             lngErrCount += 1
                         End If
                     Case cmdInfoSendLinker.Name
@@ -661,7 +663,7 @@ L0:
                             End If
                         Else
                             MsgBox("No filename specified!", MsgBoxStyle.Critical)
-                            Exit Sub
+                            Exit For
                         End If
                     Case cmdFileDelete.Name
                         If Len(cmbFileName.Text) Then
@@ -671,10 +673,10 @@ L0:
 
                             If blnSingleThread Then
                                 ' The confirmation is asked only on the first iteration. No leaves
-                                ' with Exit Sub, so the end-of-operation block at the bottom of
-                                ' this handler does not run.
+                                ' with Exit For, so nothing is deleted and the end-of-operation
+                                ' block below still runs.
                                 If MsgBox("This operation will permanently remove the file [" & cmbFileName.Text & "] from the device(s), continue?", _
-                                MsgBoxStyle.Question + MsgBoxStyle.Critical + MsgBoxStyle.YesNo) = MsgBoxResult.No Then Exit Sub
+                                MsgBoxStyle.Question + MsgBoxStyle.Critical + MsgBoxStyle.YesNo) = MsgBoxResult.No Then Exit For
                             End If
 
                             If objNaming.File_Delete(cmbFileName.Text, dev) Then
@@ -683,7 +685,7 @@ L0:
                             End If
                         Else
                             MsgBox("No filename specified!", MsgBoxStyle.Critical)
-                            Exit Sub
+                            Exit For
                         End If
 
                     Case cmdFileSave.Name
@@ -754,7 +756,7 @@ L0:
 
                         If blnSingleThread Then
                             If MsgBox("Warning, this operation will destroy permanently all the data on the device's flash. Proceed anyway?" _
-                            , MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.YesNo) = MsgBoxResult.No Then Exit Sub
+                            , MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.YesNo) = MsgBoxResult.No Then Exit For
                         End If
 
                         RaiseEvent MultiOperationProgress("Formatting the flash of the device [" & dev.MacAddress & "]...", I)
@@ -912,7 +914,7 @@ L0:
 
                         If blnSingleThread Then
                             If MsgBox("This operation will clear the device's error list, continue anyway?" _
-                            , MsgBoxStyle.Critical + MsgBoxStyle.Question Or MsgBoxStyle.YesNo) = MsgBoxResult.No Then Exit Sub
+                            , MsgBoxStyle.Critical + MsgBoxStyle.Question Or MsgBoxStyle.YesNo) = MsgBoxResult.No Then Exit For
                         End If
 
                         RaiseEvent MultiOperationProgress("Resetting error list on device [" & dev.MacAddress & "]...", I)
