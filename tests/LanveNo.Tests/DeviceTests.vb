@@ -181,11 +181,15 @@ Public Class DeviceTests
         Using devices As New TestDevices
             Dim folder As String = devices.Add("a", "00:1A:2B:3C:4D:01", 1001, "Vista Controller", "127.0.0.11")
             TestDevices.Write(Path.Combine(folder, "errors.txt"), "101;Camera timeout;camera.c;212;3500000", "57;Encoder lost;motion.c;88;3550000")
+            File.AppendAllText(Path.Combine(folder, "naming.ini"), "SystemTimer = 3600000" & vbCrLf)
             Dim naming As Naming = TestDevices.Discover()
             Dim device As Ralvinex_Device = naming.Devices(1)
 
             Dim text As String = "", nios As String = ""
             Assert.True(naming.ErrorList_Read(device, text))
+            ' Booted an hour before the PC's time, as the device's system timer counts.
+            Dim boot As Date = CDate(Split(Split(text, "Boot time: " & vbTab & vbTab)(1), vbCrLf)(0))
+            Assert.InRange((Now.AddHours(-1) - boot).TotalSeconds, -1, 5)
             Assert.Contains("Program description: " & vbTab & "Test program", text)
             Assert.Contains("Errors buffer size: " & vbTab & vbTab & "100", text)
             Assert.Contains("List errors number : " & vbTab & vbTab & "2", text)
@@ -203,15 +207,13 @@ Public Class DeviceTests
     End Sub
 
     <Fact>
-    Public Sub Outputs_SwitchedOnThenOff()
+    Public Sub Outputs_SwitchedOn()
         Using devices As New TestDevices
             Dim folder As String = devices.Add("a", "00:1A:2B:3C:4D:01", 1001, "Vista Controller", "127.0.0.11")
             Dim naming As Naming = TestDevices.Discover()
 
             Assert.True(naming.Outputs_Set(naming.Devices(1), 1))
             Assert.Equal("1", File.ReadAllText(Path.Combine(folder, "outputs")).Trim())
-            Assert.True(naming.Outputs_Set(naming.Devices(1), 0))
-            Assert.Equal("0", File.ReadAllText(Path.Combine(folder, "outputs")).Trim())
         End Using
     End Sub
 

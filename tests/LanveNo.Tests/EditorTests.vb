@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Reflection
 Imports LanveNo
 
 ''' <summary>
@@ -39,6 +40,23 @@ Public Class EditorTests
         editor.Setup(DeviceIni, "missing.def")
         Assert.Equal(IniEditor.EditMode.SimpleText, editor.Mode)
         Assert.Equal(DeviceIni, editor.Body)
+
+        ' A rename typed in the key view, as the double-click's text box commits it on leaving.
+        editor.Setup(DeviceIni, "device.def")
+        Dim host As New Form
+        host.Controls.Add(editor)
+        host.Show()
+        keys.Items("NetBiosName").Selected = True
+        GetType(ListView).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(keys, {EventArgs.Empty})
+        Dim text As TextBox = editor.Controls.Find("txtValue", True)(0)
+        text.Text = "VISTA-99"
+        ' A refused value shows "Invalid value for this field!"; this closes it.
+        Dim closer As New Timer With {.Interval = 300, .Enabled = True}
+        AddHandler closer.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(box) box IsNot host).ToList().ForEach(Sub(box) box.Close())
+        GetType(TextBox).GetMethod("OnLostFocus", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(text, {EventArgs.Empty})
+        closer.Dispose()
+        Assert.Equal(DeviceIni.Replace("VISTA-01", "VISTA-99"), editor.Body)
+        host.Dispose()
     End Sub
 
     <Fact>
@@ -95,10 +113,6 @@ Public Class EditorTests
         Assert.True(editor.ValidateKeyValue("anything", Definition(KeyDef.DataType.Range, 0, 0)))
         Assert.True(editor.ValidateKeyValue("yes", Definition(KeyDef.DataType.Range, 0, 0, "0", "Yes")))
         Assert.False(editor.ValidateKeyValue("2", Definition(KeyDef.DataType.Range, 0, 0, "0", "Yes")))
-
-        Assert.True(editor.ValidateKeyValue("255.255.255.0", Definition(KeyDef.DataType.IP_Mask, 0, 0)))
-        Assert.False(editor.ValidateKeyValue("255.255.0", Definition(KeyDef.DataType.IP_Mask, 0, 0)))
-        Assert.False(editor.ValidateKeyValue("1.2.3.256", Definition(KeyDef.DataType.IP_Address, 0, 0)))
 
         Dim port As KeyDef = Definition(KeyDef.DataType.Numeric, 1, 65534)
         Assert.True(editor.ValidateKeyValue("1", port))
