@@ -198,7 +198,9 @@ Public Class DeviceTests
             Assert.Contains("Source file: " & vbTab & vbTab & "motion.c", text)
             Assert.Contains("Source file line: " & vbTab & vbTab & "212", text)
             Assert.True(naming.ErrorList_Read(device, nios, True))
-            Assert.Equal(text, nios)
+            ' The two reads may fall in different seconds of the PC clock, so their times are left out.
+            Dim undated As Func(Of String, String) = Function(list) System.Text.RegularExpressions.Regex.Replace(list, "\d+/\d+/\d+ [\d:]+", "")
+            Assert.Equal(undated(text), undated(nios))
 
             Assert.True(naming.ErrorList_Reset(device))
             Assert.True(naming.ErrorList_Read(device, text))
