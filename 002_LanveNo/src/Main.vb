@@ -121,16 +121,7 @@ Public Class Main
             Case cmdSettings.Name
                 'Execute settings form
                 Dim frmSettings As New frmConfig(objNamingConfiguration, Me)
-                With objNamingConfiguration
-                    ' The settings are copied into objNaming so that later calls use the new
-                    ' timeouts, ports and packet delay.
-                    objNaming.ChannelTimeout = .ChannelTimeout
-                    objNaming.DevicePort = .DevicePort
-                    objNaming.PCPort = .PCPort
-                    objNaming.DelayBetweenPackets = .DelayBetweenPackets
-                    objNaming.SendLinkerTimeout = .SendLinkerTimeout
-                    intDiscoveryTimeout = .DiscoveryTimeout
-                End With
+                HandSettingsOn()
                 frmSettings.Dispose()
                 frmSettings = Nothing
 
@@ -286,7 +277,16 @@ Public Class Main
             .MTUPacketSize = objIni.Get_Key("Parameters.MTUPacketSize").Value
             .PCPort = objIni.Get_Key("Parameters.PCPort").Value
             .SendLinkerTimeout = objIni.Get_Key("Parameters.SendLinkerTimeout").Value
+        End With
+        HandSettingsOn()
+    End Sub
 
+    ''' <summary>
+    ''' The settings are copied into objNaming so that later calls use the new timeouts, ports and
+    ''' packet delay; the discoveries read the discovery timeout from intDiscoveryTimeout.
+    ''' </summary>
+    Private Sub HandSettingsOn()
+        With objNamingConfiguration
             objNaming.ChannelTimeout = .ChannelTimeout
             objNaming.DevicePort = .DevicePort
             objNaming.PCPort = .PCPort
