@@ -6,7 +6,8 @@
  *
  * The devices are the sub-folders of the folder that the environment variable RALVINEX_DEVICES
  * names (no folder, no devices). A device folder holds:
- *   naming.ini   its fixed data (MAC, SerialNumber, Description, BoardCode, ...), Key = Value lines;
+ *   naming.ini   its fixed data (MAC, SerialNumber, Description, BoardCode, ...) and behaviour
+ *                (TSKWriteMode, LostStatusAnswers), Key = Value lines;
  *   files/       its flash file system; files/device.ini, where it has them, gives the network
  *                values (IP, NetMask, Gateway, DNS, WINS, TimeServer, DHCP, NetBiosName),
  *                else naming.ini does;
@@ -40,6 +41,7 @@
 
 /* Enum_ITF_ETHERNET_NAMING_DEVICE_STATUS and _TSK_WRITE_MODE */
 #define DEVICE_READY 0
+#define TSK_WRITE_BLOCK 0
 #define TSK_WRITE_ALL_ASYNC 1
 
 #define PARAMETER_SERIAL_NUMBER 0
@@ -91,6 +93,8 @@ static char **shut_down;
 static int shut_down_count;
 static ClockOffset *clocks;
 static int clock_count;
+static char lost_device[PATH_MAX];
+static int lost_answers;
 
 /* ---------------------------------------------------------------- text and files */
 
@@ -584,12 +588,33 @@ int itf_ethNamingGetInfo(int handle, int index, int *data, int size, int *read)
     return code;
 }
 
+/* The TSK write mode that naming.ini gives (TSKWriteMode), else whole files at once. */
+static int tsk_write_mode(const char *device)
+{
+    char text[64];
+    return device_value(device, "TSKWriteMode", text, sizeof text) ? atoi(text) : TSK_WRITE_ALL_ASYNC;
+}
+
+/* After a flash command, a device leaves as many status reads unanswered as its naming.ini gives
+   as LostStatusAnswers. */
+static void lose_status_answers(const char *device)
+{
+    char text[64];
+    snprintf(lost_device, sizeof lost_device, "%s", device);
+    lost_answers = device_value(device, "LostStatusAnswers", text, sizeof text) ? atoi(text) : 0;
+}
+
 int itf_ethNamingReadStatus(int handle, int index, ITF_NamingStatus *status)
 {
     int code;
-    if (!device_at(handle, index, &code))
+    const char *device = device_at(handle, index, &code);
+    if (!device)
         return code;
-    status->TSKWriteMode = TSK_WRITE_ALL_ASYNC;
+    if (lost_answers > 0 && strcmp(device, lost_device) == 0) {
+        lost_answers--;
+        return ITF_ERROR_TIMEOUT;
+    }
+    status->TSKWriteMode = tsk_write_mode(device);
     status->Status = DEVICE_READY;
     return ITF_OK;
 }
@@ -850,20 +875,24 @@ int itf_ethNamingFormatFFS(int handle, int index)
         }
         closedir(dir);
     }
+    lose_status_answers(device);
     return ITF_OK;
 }
 
 int itf_ethNamingDefragFFS(int handle, int index)
 {
     int code;
-    device_at(handle, index, &code);
+    const char *device = device_at(handle, index, &code);
+    if (device)
+        lose_status_answers(device);
     return code;
 }
 
 /* ---------------------------------------------------------------- TSK programs */
 
-/* Starts sending a TSK file; AsynchGetStatus reports its progress over several reads. */
-int itf_ethNamingAsynchWriteTsk(int handle, int index, const char *pc_path)
+/* Starts sending a TSK file; AsynchGetStatus reports its progress over several reads. A device
+   in block write mode takes it only in packets: a whole file sent to it ends with an error. */
+static int write_tsk(int handle, int index, const char *pc_path, int whole)
 {
     int code, size;
     const char *device = device_at(handle, index, &code);
@@ -871,6 +900,10 @@ int itf_ethNamingAsynchWriteTsk(int handle, int index, const char *pc_path)
     char *content;
     if (!device)
         return code;
+    if (whole && tsk_write_mode(device) == TSK_WRITE_BLOCK) {
+        finish(ch, ITF_ERROR, NULL, 0);
+        return ITF_ERROR;
+    }
     if (!(content = read_file(pc_path, &size)))
         return ITF_ERROR_FILE_NOT_FOUND;
     finish(ch, ITF_OK, (unsigned char *)content, size);
@@ -880,10 +913,15 @@ int itf_ethNamingAsynchWriteTsk(int handle, int index, const char *pc_path)
     return ITF_OK;
 }
 
+int itf_ethNamingAsynchWriteTsk(int handle, int index, const char *pc_path)
+{
+    return write_tsk(handle, index, pc_path, 1);
+}
+
 int itf_ethNamingAsynchPacketWriteTsk(int handle, int index, const char *pc_path, int packet_size)
 {
     (void)packet_size;
-    return itf_ethNamingAsynchWriteTsk(handle, index, pc_path);
+    return write_tsk(handle, index, pc_path, 0);
 }
 
 int itf_ethNamingReadTsk(int handle, int index, const char *pc_path)
@@ -973,8 +1011,6 @@ static int read_errors(int handle, int index, int count)
             *field[n]++ = 0;
         number = atoi(field[0]);
         memcpy(r + 64, &number, 4);
-        /* ErrorList_Read takes the code from offset 120 of each record. */
-        memcpy(r + 120, &number, 4);
         put_text(r, 64, field[1] ? trim(field[1]) : "");
         put_text(r + 68, 32, field[2] ? trim(field[2]) : "");
         number = field[3] ? atoi(field[3]) : 0;

@@ -212,7 +212,6 @@ Public Class Naming
         pcport = 0
         timeout = 0
         status2 = CType(itf_OpenChannel(strIP, FileId, lngReserved, pcport, timeout, -1), Enum_ITF_ERROR_CODE)
-        MsgBox("OPENCHANNEL=" & CInt(status2))
 
         '*********************************************************************************
 
@@ -235,6 +234,7 @@ Public Class Naming
 
                     Destination = Trim(strValue)   ' Return the value directly within the variable
 
+                    itf_ethNamingClose(FileId)
                     Return True
                 ElseIf readStatus = Enum_ITF_ERROR_CODE.ITF_ERROR_DIMENSION Then
                     lngImageMax = FileRead
@@ -247,10 +247,12 @@ Public Class Naming
             RaiseEvent ErrorEvent(Me, "File_Read", 1000, "Invalid naming id for this device")
         End If
 
+        itf_ethNamingClose(FileId)
         Return False
 
 ErrorHandler:
         Debug.Print("[" & Me.ToString & "]." & System.Reflection.MethodBase.GetCurrentMethod().Name & ": " & Err.Description)
+        itf_ethNamingClose(FileId)
         Return False
     End Function
 
@@ -478,7 +480,7 @@ ErrorHandler:
         Status = itf_ethNamingInitOpenParameter(stc)
         If Status <> Enum_ITF_ERROR_CODE.ITF_OK Then
             DisplayITF_Status(Status)
-            Return True
+            Return False
         End If
 
         ' Set PC IP address (default)
@@ -506,28 +508,28 @@ ErrorHandler:
         End If
 
         ' Channel RX timeout - System Function
-        Status = itf_ethNamingSetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_TIMEOUT_RX, VarPtr(intChannelTimeout), Len(intChannelTimeout))
+        Status = itf_ethNamingSetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_TIMEOUT_RX, intChannelTimeout, Len(intChannelTimeout))
         If Status <> Enum_ITF_ERROR_CODE.ITF_OK Then
             itf_ethNamingClose(Me.lngNHandle)
             Return False
         End If
 
         ' Channel TX timeout - System Function
-        Status = itf_ethNamingSetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_TIMEOUT_TX, VarPtr(intChannelTimeout), Len(intChannelTimeout))
+        Status = itf_ethNamingSetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_TIMEOUT_TX, intChannelTimeout, Len(intChannelTimeout))
         If Status <> Enum_ITF_ERROR_CODE.ITF_OK Then
             itf_ethNamingClose(Me.lngNHandle)
             Return False
         End If
 
         ' DOPO AVERLA MESSA IN RETE
-        Status = itf_ethNamingSetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_BROADCAST, VarPtr(lngBroadcast), Len(lngBroadcast))
+        Status = itf_ethNamingSetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_BROADCAST, lngBroadcast, Len(lngBroadcast))
         If Status <> Enum_ITF_ERROR_CODE.ITF_OK Then
             itf_ethNamingClose(Me.lngNHandle)
             Return False
         End If
 
         'SetParameter channel delay between packets
-        Status = itf_ethNamingSetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_DELAY_BETWEEN_PACKETS, VarPtr(intDelayBetweenPackets), Len(intDelayBetweenPackets))
+        Status = itf_ethNamingSetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_DELAY_BETWEEN_PACKETS, intDelayBetweenPackets, Len(intDelayBetweenPackets))
         If Status <> Enum_ITF_ERROR_CODE.ITF_OK Then
             DisplayITF_Status(Status)
             itf_ethNamingClose(Me.lngNHandle)
@@ -535,7 +537,7 @@ ErrorHandler:
         End If
 
         ' Set RX Buffer size (also not used but important to keep same value of [itfcmd.dll] because is not implemented to work with file)
-        Status = itf_ethNamingSetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_BUFFER_SIZE_RX, VarPtr(intBufferSizeRX), Len(intBufferSizeRX))
+        Status = itf_ethNamingSetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_BUFFER_SIZE_RX, intBufferSizeRX, Len(intBufferSizeRX))
         If Status <> Enum_ITF_ERROR_CODE.ITF_OK Then
             DisplayITF_Status(Status)
             itf_ethNamingClose(Me.lngNHandle)
@@ -543,14 +545,14 @@ ErrorHandler:
         End If
 
         ' Set TX Buffer size (not used but important to keep same value of [itfcmd.dll])
-        Status = itf_ethNamingSetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_BUFFER_SIZE_TX, VarPtr(intBufferSizeTX), Len(intBufferSizeTX))
+        Status = itf_ethNamingSetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_BUFFER_SIZE_TX, intBufferSizeTX, Len(intBufferSizeTX))
         If Status <> Enum_ITF_ERROR_CODE.ITF_OK Then
             itf_ethNamingClose(Me.lngNHandle)
             Return False
         End If
 
         ' Retries repeate a command setted time when no answer came from Device
-        Status = itf_ethNamingSetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_RETRIES, VarPtr(intRetries), Len(intRetries))
+        Status = itf_ethNamingSetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_RETRIES, intRetries, Len(intRetries))
         If Status <> Enum_ITF_ERROR_CODE.ITF_OK Then
             itf_ethNamingClose(Me.lngNHandle)
             Return False
@@ -668,7 +670,6 @@ ErrorHandler:
                 strNLocalIp = IP
                 uiOk = True
             Else
-                RaiseEvent DiscoveryComplete(Me, NewDevicesFound)
                 uiOk = True
             End If
         Else
@@ -1168,7 +1169,7 @@ ErrorHandler:
             End If
 JumpAtWrite:
             ' If we have setted the type ethernet naming, setting to write in flash then in the first case i use the write_all command
-            If DeviceStatus.TSKWriteMode = Enum_ITF_ETHERNET_NAMING_TSK_WRITE_MODE.ITF_ETHERNET_NAMING_TSK_WRITE_ALL_ASYNC Or 2 Then
+            If DeviceStatus.TSKWriteMode = Enum_ITF_ETHERNET_NAMING_TSK_WRITE_MODE.ITF_ETHERNET_NAMING_TSK_WRITE_ALL_ASYNC Or DeviceStatus.TSKWriteMode = Enum_ITF_ETHERNET_NAMING_TSK_WRITE_MODE.ITF_ETHERNET_NAMING_TSK_WRITE_ALL_SYNC Then
                 ' Async if used newer devices
                 Status = itf_ethNamingAsynchWriteTsk(lngNHandle, Device.SYS_NamingIndex, TSKPath)
             Else
@@ -1258,9 +1259,11 @@ Raising:
             GoTo Raising
         End If
 
+        Me.Enabled = True
         If Status = Enum_ITF_ERROR_CODE.ITF_OK Then Return Enum_ITF_ERROR_CODE.ITF_OK
 
 Raising:
+        Me.Enabled = True
         Return Enum_ITF_ERROR_CODE.ITF_ERROR
 
     End Function
@@ -1785,9 +1788,9 @@ Raising:
             ' ERROR LIST
             ptr = Len(ErrorList.Header)
 
-            ' Each error record advances 128 bytes and its last field reads 4 bytes further
+            ' Each error record takes 128 bytes
             If ErrorList.Header.ListErrNumber < 0 OrElse ptr < 0 OrElse _
-               (ErrorList.Header.ListErrNumber > 0 AndAlso CLng(ptr) + CLng(ErrorList.Header.ListErrNumber) * 128L + 4L > CLng(Data.Length)) Then
+               (ErrorList.Header.ListErrNumber > 0 AndAlso CLng(ptr) + CLng(ErrorList.Header.ListErrNumber) * 128L > CLng(Data.Length)) Then
                 GoTo ErrorHandler
             End If
 
@@ -1812,10 +1815,9 @@ Raising:
                     ' 116
                     .freestack = BitConverter.ToInt32(Data, ptr) : ptr += 4
                     ' 120
-                    .errorcod = BitConverter.ToInt32(Data, ptr) : ptr += 4
-                    ' 124
                     .notused(0) = BitConverter.ToInt32(Data, ptr) : ptr += 4
-                    .notused(1) = BitConverter.ToInt32(Data, ptr)
+                    ' 124
+                    .notused(1) = BitConverter.ToInt32(Data, ptr) : ptr += 4
                 End With
             Next i
 
@@ -1961,7 +1963,7 @@ ErrorHandler:
 
                 i = CType((startaddress + Len(stcParamHdr)) / 4, Integer)
 
-                Marshal.Copy(InfoBuffer, i, CType(VarPtr(info), IntPtr), CType(Dimension / 4, Integer))
+                Buffer.BlockCopy(InfoBuffer, i * 4, info, 0, CType(Dimension / 4, Integer) * 4)
 
                 Dim enc As System.Text.ASCIIEncoding = New System.Text.ASCIIEncoding()
                 Dim rv As String = enc.GetString(info)
@@ -2348,11 +2350,11 @@ ErrorHandler:
     End Function
 
     <System.Runtime.InteropServices.DllImport("Global_Interface.dll", SetLastError:=True, CharSet:=CharSet.Ansi, ExactSpelling:=True, CallingConvention:=CallingConvention.StdCall)> _
-    Private Shared Function itf_ethNamingSetParameter(ByVal chHandle As Integer, ByVal code As Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER, ByVal Value As IntPtr, ByVal Size As Integer) As Integer
+    Private Shared Function itf_ethNamingSetParameter(ByVal chHandle As Integer, ByVal code As Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER, ByRef Value As Integer, ByVal Size As Integer) As Integer
     End Function
 
     <System.Runtime.InteropServices.DllImport("Global_Interface.dll", SetLastError:=True, CharSet:=CharSet.Ansi, ExactSpelling:=True, CallingConvention:=CallingConvention.StdCall)> _
-    Private Shared Function itf_ethNamingGetParameter(ByVal chHandle As Integer, ByVal code As Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER, ByVal Value As IntPtr, ByVal Size As Integer) As Integer
+    Private Shared Function itf_ethNamingGetParameter(ByVal chHandle As Integer, ByVal code As Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER, ByRef Value As Integer, ByVal Size As Integer) As Integer
     End Function
 
     <System.Runtime.InteropServices.DllImport("Global_Interface.dll", SetLastError:=True, CharSet:=CharSet.Ansi, ExactSpelling:=True, CallingConvention:=CallingConvention.StdCall)> _
@@ -2531,7 +2533,7 @@ ErrorHandler:
         'Kernel BroadCast 
         Dim retry As Integer = 0
         Dim BroadCastged As Integer = 0
-        itf_ethNamingGetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_BROADCAST, VarPtr(BroadCastged), Len(BroadCastged))
+        itf_ethNamingGetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_BROADCAST, BroadCastged, Len(BroadCastged))
 
         Do
             Status = itf_ethNamingReadStatus(lngNHandle, lngDeviceId, DeviceStatus)

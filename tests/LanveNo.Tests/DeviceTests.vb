@@ -143,6 +143,13 @@ Public Class DeviceTests
 
             Assert.Equal(Enum_ITF_ERROR_CODE.ITF_OK, naming.TSK_Read(back, naming.Devices(1)))
             Assert.Equal(File.ReadAllBytes(sent), File.ReadAllBytes(back))
+
+            ' A device in block write mode takes the program in packets.
+            Dim block As String = devices.Add("b", "00:1A:2B:3C:4D:02", 1002, "Vista Controller", "127.0.0.12")
+            File.AppendAllText(Path.Combine(block, "naming.ini"), "TSKWriteMode = 0" & vbCrLf)
+            naming = TestDevices.Discover()
+            Assert.True(naming.TSK_Write(sent, naming.Devices("00:1A:2B:3C:4D:02")))
+            Assert.Equal(File.ReadAllBytes(sent), File.ReadAllBytes(Path.Combine(block, "program.tsk")))
         End Using
     End Sub
 
@@ -156,6 +163,10 @@ Public Class DeviceTests
             Assert.True(File.Exists(Path.Combine(folder, "files", "device.ini")))
             Assert.True(naming.FFS_Format(naming.Devices(1)))
             Assert.Empty(Directory.GetFiles(Path.Combine(folder, "files")))
+
+            ' On the broadcast channel, a status answer lost after the command is waited out.
+            File.AppendAllText(Path.Combine(folder, "naming.ini"), "LostStatusAnswers = 1" & vbCrLf)
+            Assert.True(naming.FFS_Defrag(naming.Devices(1)))
         End Using
     End Sub
 
@@ -241,13 +252,23 @@ Public Class DeviceTests
             Dim folder As String = devices.Add("a", "00:1A:2B:3C:4D:01", 1001, "Vista Controller", "127.0.0.11")
             File.WriteAllText(Path.Combine(folder, "image"), "IMAGE DATA")
             Dim naming As Naming = TestDevices.Discover()
-            ' Request_Image shows the channel's status in a message box; this closes it.
+            ' Closes and counts any box that Request_Image shows; it should show none.
+            Dim boxes As Integer = 0
             Dim closer As New Timer With {.Interval = 300, .Enabled = True}
-            AddHandler closer.Tick, Sub() Application.OpenForms.Cast(Of Form).ToList().ForEach(Sub(box) box.Close())
+            AddHandler closer.Tick, Sub()
+                                        For Each box As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                            boxes += 1
+                                            box.Close()
+                                        Next
+                                    End Sub
 
             Dim image As String = ""
-            Assert.True(naming.Request_Image("", naming.Devices(1), image))
+            ' More reads than the driver has channels: each read closes the channel it opens.
+            For i As Integer = 1 To 64
+                Assert.True(naming.Request_Image("", naming.Devices(1), image))
+            Next
             closer.Dispose()
+            Assert.Equal(0, boxes)
             Assert.Equal("IMAGE DATA", image.TrimEnd(ChrW(0)))
         End Using
     End Sub
