@@ -152,6 +152,7 @@ Public Class Ini
         ' Returning here keeps the success path out of the cleanup below.
         Return True
 ErrHandler:
+        If Writer IsNot Nothing Then Writer.Close()
         If System.IO.File.Exists(TempPath) Then System.IO.File.Delete(TempPath)
         Return False
     End Function

@@ -291,9 +291,7 @@ Public Class IniEditor
     Public Function ValidateKeyValue(ByVal Value As String, ByVal Def As KeyDef) As Boolean
         Select Case Def.Type
             Case KeyDef.DataType.String
-                If IsNumeric(Value) Then
-                    Return (True)
-                End If
+                Return (True)
             ' With no listed values any constant is accepted. Otherwise the upper-cased value must
             ' be in Values.
             Case KeyDef.DataType.Range
@@ -365,6 +363,7 @@ Public Class IniEditor
                 Mode = 1 - Mode
             Case cmdSave.Name
                 Dim strTempFile As String
+                Dim objFS As StreamWriter = Nothing
 
                 ' The content is written to a temp file first and then moved over the target. A
                 ' failed write therefore never leaves the chosen file half written.
@@ -377,7 +376,7 @@ Public Class IniEditor
                             ' Body reads from the parsed keys in Enhaced mode and from the text
                             ' box otherwise.
                             Dim strContent As String = Body
-                            Dim objFS As New StreamWriter(strTempFile)
+                            objFS = New StreamWriter(strTempFile)
 
                             objFS.Write(strContent)
                             objFS.Close()
@@ -389,7 +388,11 @@ Public Class IniEditor
                             File.Move(strTempFile, .FileName)
                         End If
                     End With
+                    ' The temp file is left unused when the dialog is cancelled.
+                    If (File.Exists(strTempFile)) Then File.Delete(strTempFile)
                 Catch ex As Exception
+                    MsgBox("Error while saving the file: " & ex.Message, MsgBoxStyle.Critical)
+                    If objFS IsNot Nothing Then objFS.Close()
                     If (File.Exists(strTempFile)) Then
                         File.Delete(strTempFile)
                     End If

@@ -185,6 +185,8 @@ Public Class Main
         Dim values(UBound(parts)) As Integer
         Dim result As String = ""
         For i As Integer = LBound(parts) To UBound(parts)
+            ' A part that is not a number makes the whole address invalid.
+            If Not IsNumeric(parts(i)) Then Return "0.0.0.0"
             parts(i) = CInt(parts(i)).ToString
             result &= parts(i) & IIf(i <> UBound(parts), Separator, "")
         Next
@@ -439,6 +441,7 @@ L0:
         cmbNetworkInterface.Items.Clear()
         cmbNetworkInterface.Items.Add("0.0.0.0")
         cmbNetworkInterface.Items.Add("127.0.0.1")
+        If cmbNetworkInterface.Items.Contains(Trim(DefaultIp)) Then cmbNetworkInterface.Text = Trim(DefaultIp)
         For count = 0 To ipArray.GetUpperBound(0)
             If ipArray(count).AddressFamily = Sockets.AddressFamily.InterNetwork Then
                 cmbNetworkInterface.Items.Add(ipArray(count).ToString())

@@ -14,7 +14,8 @@ Public Class Progress
         Me.objNaming = Naming
         ' objParent is typed as Main, so a Parent that is not a Main fails the conversion here.
         Me.objParent = Parent
-        ' Both buttons start hidden. Ok is shown only when MultiOperationEnd receives timeout -1.
+        ' Both buttons start hidden. Abort is shown while a multi-device operation runs, and Ok only
+        ' when MultiOperationEnd receives timeout -1.
         Me.cmdOk.Visible = False
         Me.cmdAbort.Visible = False
 
@@ -77,6 +78,7 @@ Public Class Progress
         Me.pbProgress.Maximum = Max
         Me.pbProgress.Value = 0
         Me.cmdOk.Visible = False
+        Me.cmdAbort.Visible = True
         Me.Refresh()
     End Sub
 

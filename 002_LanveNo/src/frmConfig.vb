@@ -37,6 +37,10 @@ Public Class frmConfig
 
             Case cmdOk.Name
 
+                ' Every text is converted before any setting changes, so a bad one changes none.
+                For Each objText As TextBox In New TextBox() {txtChannelTimeout, txtDelayBetweenPackets, txtDevicePort, txtDiscoveryTimeout, txtLinkerTimeout, txtMTUPacketSize, txtPCPort, txtBlockWriteRetries}
+                    Dim intValue As Integer = objText.Text
+                Next
                 With Me.objNamingConfiguration
                     .ChannelTimeout = Me.txtChannelTimeout.Text
                     .DelayBetweenPackets = Me.txtDelayBetweenPackets.Text
@@ -48,7 +52,7 @@ Public Class frmConfig
                     .BlockWriteRetryes = Me.txtBlockWriteRetries.Text
                 End With
 
-            ' Cancel only hides the dialog and writes nothing.
+            ' Cancel only closes the dialog and writes nothing.
             Case cmdCancel.Name
 
         End Select

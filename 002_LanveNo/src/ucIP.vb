@@ -22,8 +22,7 @@ Public Class ucIP
 
     ''' <summary>
     ''' A value of -1 means there is no length limit, and TEXT_KEYDOWN then ignores every key.
-    ''' GetMaxLenght is only called from the HexValues, Min and Max setters, so this stays -1 until
-    ''' one of them is set.
+    ''' GetMaxLenght sets it in the constructor and again in the HexValues, Min and Max setters.
     ''' </summary>
     Private intMaxLenght As Integer = -1
 
@@ -224,7 +223,7 @@ ERRORE:
             If intMin > intMax Then
                 Dim intTemp As Integer = intMax
                 Max = intMin
-                intMax = intTemp
+                intMin = intTemp
 
             End If
 
@@ -283,9 +282,11 @@ ERRORE:
                 RemoveHandler objFields(intLoop).Validating, AddressOf TEXT_VALIDATOR
                 RemoveHandler objFields(intLoop).KeyDown, AddressOf TEXT_KEYDOWN
                 RemoveHandler objFields(intLoop).Click, AddressOf TEXT_CLICK
+                objFields(intLoop).Dispose()
 
                 If intLoop <> intUbound Then
                     Me.Controls.Remove(objSeparators(intLoop))
+                    objSeparators(intLoop).Dispose()
                 End If
 
             Next
@@ -367,6 +368,7 @@ ERRORE:
 
         ' Add any initialization after the InitializeComponent() call.
         Me.Fields = 4           ' default value.
+        GetMaxLenght()
 
     End Sub
 
@@ -381,8 +383,10 @@ ERRORE:
             ' The last field has no separator after it, so adding one separator width lets the
             ' fields fill the control exactly. For example, a width of 300, a separator width of
             ' 10 and 4 fields give a slot of (300 + 10) / 4 = 77.5 and a box width of 67.5.
-            Dim Width As Single = (Me.Width + objSeparators(0).Width) / objFields.Length
-            Dim intWidth As Single = Width - objSeparators(0).Width
+            ' A single field has no separator.
+            Dim intSeparator As Integer = If(objSeparators(0) Is Nothing, 0, objSeparators(0).Width)
+            Dim Width As Single = (Me.Width + intSeparator) / objFields.Length
+            Dim intWidth As Single = Width - intSeparator
 
             For intLoop As Integer = LBound(objFields) To UBound(objFields)
 
@@ -426,11 +430,13 @@ ERRORE:
 
                 If Valore < intMin Then
                     sender.text = IIf(blnAllowHex, Hex(intMin), intMin)
+                    Valore = intMin
 
                 End If
 
                 If Valore > intMax Then
                     sender.text = IIf(blnAllowHex, Hex(intMax), intMax)
+                    Valore = intMax
 
                 End If
 
@@ -441,7 +447,7 @@ ERRORE:
                 End If
             Else
                 ' An empty box is replaced with Min.
-                sender.text = intMin
+                sender.text = IIf(blnAllowHex, Hex(intMin), intMin)
 
             End If
 
@@ -465,7 +471,7 @@ ERRORE:
                 If (sender.selectionlength = 0) Then
                     ' Gestione dei tasti
                     Select Case (e.KeyCode)
-                        Case Keys.Back
+                        Case Keys.Back, Keys.Delete, Keys.Home, Keys.End, Keys.ShiftKey
                             ' Non fare niente.
                         Case Keys.Left
                             SelectNextControl(sender, False, False, False, False)

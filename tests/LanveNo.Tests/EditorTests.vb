@@ -59,6 +59,48 @@ Public Class EditorTests
         host.Dispose()
     End Sub
 
+    Private Shared Function AllControls(ByVal Parent As Control) As IEnumerable(Of Control)
+        Return Parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(AllControls(c)))
+    End Function
+
+    <Fact>
+    Public Sub Save_WritesTheBodyAndTellsWhenItCannot()
+        Dim editor As New IniEditor
+        editor.Setup(DeviceIni, "device.def")
+        Dim host As New Form
+        host.Controls.Add(editor)
+        host.Show()
+        Dim target As String = Path.Combine(Path.GetTempPath(), "editor-" & Guid.NewGuid().ToString("N") & ".ini")
+        Dim boxes As New List(Of String)
+        ' Types the file name into the save dialog and presses Save; closes and counts any other box.
+        Dim answer As New Timer With {.Interval = 300, .Enabled = True}
+        AddHandler answer.Tick, Sub()
+                                    Dim top As Form = Application.OpenForms(Application.OpenForms.Count - 1)
+                                    If top Is host Then Exit Sub
+                                    Dim name As ComboBox = AllControls(top).OfType(Of ComboBox).FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+                                    If name Is Nothing Then
+                                        boxes.Add(top.Text)
+                                        top.Close()
+                                    Else
+                                        name.Text = target
+                                        AllControls(top).OfType(Of Button).First(Function(b) b.Text = "Save").PerformClick()
+                                    End If
+                                End Sub
+        Dim save As Control = editor.Controls.Find("cmdSave", True)(0)
+        Dim click As MethodInfo = GetType(Button).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance)
+        click.Invoke(save, {EventArgs.Empty})
+        Assert.Equal(DeviceIni, File.ReadAllText(target))
+        Assert.Empty(boxes)
+        File.Delete(target)
+
+        ' A folder that takes no files: the failure is shown.
+        target = "/proc/editor.ini"
+        click.Invoke(save, {EventArgs.Empty})
+        answer.Dispose()
+        Assert.Equal(1, boxes.Count)
+        host.Dispose()
+    End Sub
+
     <Fact>
     Public Sub IniDecode_KeepsTheFirstOfARepeatedKeyAndSkipsComments()
         Dim ini As New Ini
@@ -107,8 +149,7 @@ Public Class EditorTests
     <Fact>
     Public Sub ValidateKeyValue_FollowsEachTypesRule()
         Dim editor As New IniEditor
-        Assert.True(editor.ValidateKeyValue("42", Definition(KeyDef.DataType.String, 0, 0)))
-        Assert.False(editor.ValidateKeyValue("VISTA-01", Definition(KeyDef.DataType.String, 0, 0)))
+        Assert.True(editor.ValidateKeyValue("VISTA-01", Definition(KeyDef.DataType.String, 0, 0)))
 
         Assert.True(editor.ValidateKeyValue("anything", Definition(KeyDef.DataType.Range, 0, 0)))
         Assert.True(editor.ValidateKeyValue("yes", Definition(KeyDef.DataType.Range, 0, 0, "0", "Yes")))

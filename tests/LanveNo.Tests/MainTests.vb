@@ -99,6 +99,30 @@ Public Class MainTests
     End Sub
 
     <Fact>
+    Public Sub SingleSearch_FindsTheDeviceAtTheIPAndRefusesAnEmptyOne()
+        WithoutSettings(Sub(devices)
+            devices.Add("a", "00:1A:2B:3C:4D:01", 1001, "Vista Controller", "127.0.0.11")
+            devices.Add("b", "00:1A:2B:3C:4D:02", 1002, "Vista Controller", "127.0.0.12")
+            Dim form As LanveNo.Main = Open()
+            Dim ip As Control = Find(form, "txtDeviceIP")
+            ip.Text = "127.0.0.12"
+            Click(form, "cmdSearchUDP")
+            Assert.Equal(New String() {"1002"}, CType(Find(form, "lvDevices"), ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+
+            ip.Controls.OfType(Of TextBox).First(Function(box) box.Text = "127").Text = ""
+            Dim refused As Boolean = False
+            Using Answer(form, Sub(box)
+                                   refused = True
+                                   box.Close()
+                               End Sub)
+                Click(form, "cmdSearchUDP")
+            End Using
+            Assert.True(refused)
+            form.Close()
+        End Sub)
+    End Sub
+
+    <Fact>
     Public Sub Settings_OkHandsTheValuesOnAndCancelKeepsThem()
         WithoutSettings(Sub(devices)
             Dim form As LanveNo.Main = Open()

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Reflection
 Imports LanveNo
 Imports LanveNo.FileIni
 
@@ -42,6 +43,21 @@ Public Class SettingsRulesTests
         Finally
             File.Delete(path)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub UcIP_MinAboveMaxSwapsThemAndLeavingAHexBoxClampsIt()
+        Dim ip As New ucIP
+        ip.Min = 300
+        Assert.Equal(New Integer() {255, 300}, {ip.Min, ip.Max})
+
+        ip.HexValues = True
+        ip.Min = 0
+        ip.Max = 15
+        Dim box As TextBox = ip.Controls.OfType(Of TextBox).Last()
+        box.Text = "1F"
+        GetType(Control).GetMethod("OnValidating", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box, {New System.ComponentModel.CancelEventArgs})
+        Assert.Equal("0F", box.Text)
     End Sub
 
     <Fact>

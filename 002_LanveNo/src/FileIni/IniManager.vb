@@ -103,6 +103,7 @@ Namespace FileIni
         ''' </summary>
         Public Function Save(Optional ByVal Path As String = "") As Boolean
             Dim _Path As String = ""
+            Dim File As System.IO.StreamWriter = Nothing
             Try
                 ' GetTempFileName returns a full path and creates the file. Combine with a rooted
                 ' second argument yields that path unchanged.
@@ -112,7 +113,7 @@ Namespace FileIni
                 ' temporary file is removed below.
                 If Len(Path) = 0 Then Path = strIPath
                 If Len(Path) Then
-                    Dim File As New System.IO.StreamWriter(_Path)
+                    File = New System.IO.StreamWriter(_Path)
                     File.NewLine = vbCrLf
                     For Each Key As IniKey In SortSections(colIParameters)
                         ' Section is rewritten in place with brackets, so keys keep "[X]" after
@@ -135,6 +136,7 @@ Namespace FileIni
                     Return True
                 End If
             Catch
+                If File IsNot Nothing Then File.Close()
             End Try
             If System.IO.File.Exists(_Path) Then System.IO.File.Delete(_Path)
             Return False
