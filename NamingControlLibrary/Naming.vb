@@ -1,7 +1,7 @@
 Option Explicit On
 Option Infer Off
 
-Imports ITF_Definitions
+Imports NamingControlLibrary.ITF_Definitions
 Imports System.Runtime.InteropServices
 
 Public Class Naming
