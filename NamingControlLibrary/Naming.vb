@@ -117,7 +117,7 @@ Public Class Naming
 
 #End Region
 
-#Region "Class Disposal Events"
+#Region "Events"
     Public Event ErrorEvent(ByVal Source As Naming, ByRef [Function] As String, ByRef Code As Integer, ByRef Description As String)
     Public Event DiscoveryComplete(ByVal Source As Naming, ByRef Devices As Collection)
     Public Event DiscoveryBegin(ByVal Source As Naming)
@@ -190,7 +190,7 @@ Public Class Naming
 
         '****************************
         ' ITF variables
-        Dim FileId As Integer
+        Dim lngHandle As Integer
         Dim FileRead As Integer
         Dim dataITF() As Byte
         Dim strValue As String
@@ -199,31 +199,31 @@ Public Class Naming
         Dim readStatus As Enum_ITF_ERROR_CODE
         Dim lngDevices() As Integer
         Dim strIP As String
-        Dim pcport As Integer
-        Dim timeout As Integer
+        Dim lngInfo As Integer
+        Dim lngInfoCount As Integer
 
         '**********************************
         Dim enc As System.Text.ASCIIEncoding
 
-        FileId = 0
+        lngHandle = 0
         lngReserved = 0
         ReDim lngDevices(1)
         strIP = Device.IP
-        pcport = 0
-        timeout = 0
-        status2 = CType(itf_OpenChannel(strIP, FileId, lngReserved, pcport, timeout, -1), Enum_ITF_ERROR_CODE)
+        lngInfo = 0
+        lngInfoCount = 0
+        status2 = CType(itf_OpenChannel(strIP, lngHandle, lngReserved, lngInfo, lngInfoCount, -1), Enum_ITF_ERROR_CODE)
 
         '*********************************************************************************
 
 
-        ' Check if a valid ITF File ID has been provided:
+        ' Check if a valid naming index has been provided:
         If Device.SYS_NamingIndex <> -1 Then
             Do
                 '********************************************************************************
                 ReDim dataITF(lngImageMax)
 
                 ' Read a device image into an array: 
-                readStatus = CType(itf_ethWethReadImage(FileId, Device.SYS_NamingIndex, dataITF, lngImageMax, FileRead), Enum_ITF_ERROR_CODE)
+                readStatus = CType(itf_ethWethReadImage(lngHandle, Device.SYS_NamingIndex, dataITF, lngImageMax, FileRead), Enum_ITF_ERROR_CODE)
 
                 ' If succesfully retrieved the ITF File, process it:
                 If readStatus = Enum_ITF_ERROR_CODE.ITF_OK Then
@@ -234,7 +234,7 @@ Public Class Naming
 
                     Destination = Trim(strValue)   ' Return the value directly within the variable
 
-                    itf_ethNamingClose(FileId)
+                    itf_ethNamingClose(lngHandle)
                     Return True
                 ElseIf readStatus = Enum_ITF_ERROR_CODE.ITF_ERROR_DIMENSION Then
                     lngImageMax = FileRead
@@ -247,12 +247,12 @@ Public Class Naming
             RaiseEvent ErrorEvent(Me, "File_Read", 1000, "Invalid naming id for this device")
         End If
 
-        itf_ethNamingClose(FileId)
+        itf_ethNamingClose(lngHandle)
         Return False
 
 ErrorHandler:
         Debug.Print("[" & Me.ToString & "]." & System.Reflection.MethodBase.GetCurrentMethod().Name & ": " & Err.Description)
-        itf_ethNamingClose(FileId)
+        itf_ethNamingClose(lngHandle)
         Return False
     End Function
 
@@ -1129,7 +1129,7 @@ ErrorHandler:
 
     End Function
 
-    ' Returns
+    ' TSK_Write
     Public Function TSK_Write(ByRef TSKPath As String, ByRef Device As Ralvinex_Device) As Boolean
         Dim TSKWriteAsync As Type_ITF_ethNamingAsynchStatus
         Dim DeviceStatus As Type_ITF_ethNamingStatus
@@ -1239,7 +1239,7 @@ Raising:
 
     End Function
 
-    ' Returns
+    ' TSK_Read
     Public Function TSK_Read(ByVal TSKPath As String, ByVal Device As Ralvinex_Device) As Enum_ITF_ERROR_CODE
 
         Dim TSKReadSync As Type_ITF_ethNamingAsynchStatus
@@ -1623,7 +1623,7 @@ Raising:
 
     End Function
 
-    ' Read_DateTime
+    ' Date_Read
     Public Function Date_Read(ByVal Device As Ralvinex_Device, ByRef Day As Integer, ByRef Month As Integer, ByRef Year As Integer) As Boolean
         Dim devicedate As Type_ITF_Date
 
@@ -1637,7 +1637,7 @@ Raising:
         Return False
     End Function
 
-    ' Write_DateTime
+    ' Date_Write
     Public Function Date_Write(ByVal Device As Ralvinex_Device, ByVal Day As Integer, ByVal Month As Integer, ByVal Year As Integer) As Boolean
         Dim devicedate As Type_ITF_Date
         devicedate.dDay = Day
@@ -1651,7 +1651,7 @@ Raising:
         Return False
     End Function
 
-    ' Read_DateTime
+    ' Time_Read
     Public Function Time_Read(ByVal Device As Ralvinex_Device, ByRef Hour As Integer, ByRef Minutes As Integer, ByRef Seconds As Integer, ByRef Milliseconds As Integer) As Boolean
         Dim deviceTime As Type_ITF_Time
 
@@ -1665,7 +1665,7 @@ Raising:
         Return False
     End Function
 
-    ' Write_DateTime
+    ' Time_Write
     Public Function Time_Write(ByVal Device As Ralvinex_Device, ByVal Hour As Integer, ByVal Minutes As Integer, ByVal Seconds As Integer, ByVal Milliseconds As Integer) As Boolean
         Dim deviceTime As Type_ITF_Time
         deviceTime.tHour = Hour
@@ -2171,7 +2171,7 @@ ErrorHandler:
     End Function
 
     ' Returns the local PC addresses (address-mask), loopback excluded
-    Public Function GetLocalPCIPAddresses(ByRef TartegStringArray() As String) As Boolean
+    Public Function GetLocalPCIPAddresses(ByRef TargetStringArray() As String) As Boolean
         Dim TableSize As Integer
         Dim TableBuffer() As Byte
         Dim IPTable As MIB_IPADDRTABLE = New MIB_IPADDRTABLE()
@@ -2191,7 +2191,7 @@ ErrorHandler:
             GetIpAddrTable(TableBuffer(0), TableSize, False)
             CopyMemory2(IPTable.dEntrys, TableBuffer(0), 4)
 
-            ReDim TartegStringArray(IPTable.dEntrys - 2)
+            ReDim TargetStringArray(IPTable.dEntrys - 2)
             AddressCount = 0
             ReDim AddressBytes(3)
             ReDim MaskBytes(3)
@@ -2204,7 +2204,7 @@ ErrorHandler:
                 Next intJ
                 strAddress = ConvertAddressToString(AddressBytes)
                 If strAddress <> "127.0.0.1" Then
-                    TartegStringArray(AddressCount) = strAddress & "-" & ConvertAddressToString(MaskBytes)
+                    TargetStringArray(AddressCount) = strAddress & "-" & ConvertAddressToString(MaskBytes)
                     AddressCount = AddressCount + 1
                 End If
             Next intI
@@ -2532,14 +2532,14 @@ ErrorHandler:
     Private Function WaitDeviceStatus(ByRef lngDeviceId As Integer, ByRef DeviceStatus As Type_ITF_ethNamingStatus) As Enum_ITF_ERROR_CODE
         'Kernel BroadCast 
         Dim retry As Integer = 0
-        Dim BroadCastged As Integer = 0
-        itf_ethNamingGetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_BROADCAST, BroadCastged, Len(BroadCastged))
+        Dim BroadcastMode As Integer = 0
+        itf_ethNamingGetParameter(lngNHandle, Enum_ITF_ETHERNET_NAMING_CHANNEL_CODE_PARAMETER.ITF_ETHERNET_NAMING_CHANNEL_CODE_BROADCAST, BroadcastMode, Len(BroadcastMode))
 
         Do
             Status = itf_ethNamingReadStatus(lngNHandle, lngDeviceId, DeviceStatus)
 
             If Status = Enum_ITF_ERROR_CODE.ITF_ERROR_TIMEOUT Then
-                If BroadCastged = 1 Then
+                If BroadcastMode = 1 Then
                     retry = retry + 1
                     If retry > 5 Then
                         Return Enum_ITF_ERROR_CODE.ITF_ERROR
