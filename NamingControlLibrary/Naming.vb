@@ -142,7 +142,7 @@ Public Class Naming
         strNLocalIp = "0.0.0.0"                                     ' Default, use all interfaces
         intConnectionType = Enum_ITF_ETHERNET_SOCKET_TYPE.ITF_ETH_UDP
         intPCPort = 0
-        intDevicePort = CType(1003, Short)
+        intDevicePort = 1003
         intChannelTimeout = 2000
         intDelayBetweenPackets = 3000
         intRetries = 3
@@ -186,7 +186,7 @@ Public Class Naming
 
         On Error GoTo ErrorHandler
 
-        Static lngImageMax As Integer = CType(3000 * 2560, Integer)
+        Static lngImageMax As Integer = 3000 * 2560
 
         '****************************
         ' ITF variables
@@ -197,7 +197,6 @@ Public Class Naming
         Dim lngReserved As Integer
         Dim status2 As Enum_ITF_ERROR_CODE
         Dim readStatus As Enum_ITF_ERROR_CODE
-        Dim lngDevices() As Integer
         Dim strIP As String
         Dim lngInfo As Integer
         Dim lngInfoCount As Integer
@@ -207,7 +206,6 @@ Public Class Naming
 
         lngHandle = 0
         lngReserved = 0
-        ReDim lngDevices(1)
         strIP = Device.IP
         lngInfo = 0
         lngInfoCount = 0
@@ -503,7 +501,7 @@ ErrorHandler:
         ' Open channel
         Me.lngNHandle = itf_ethNamingOpen(stc)
         If Me.lngNHandle = 0 Then
-            DisplayITF_Status(1)
+            DisplayITF_Status(Enum_ITF_ERROR_CODE.ITF_ERROR)
             Return False
         End If
 
@@ -564,8 +562,7 @@ ErrorHandler:
     Public Function CloseChannel() As Boolean
         ' Have to force close Naming channel refered handle
         If Me.lngNHandle <> 0 Then
-            Dim lngP As Integer
-            lngP = itf_ethNamingClose(Me.lngNHandle)       'Closes any communication channel. 
+            itf_ethNamingClose(Me.lngNHandle)       'Closes any communication channel. 
             Me.lngNHandle = 0
             Return True
         Else
@@ -920,7 +917,7 @@ ErrorHandler:
             Next i
 
             devstatus = ReadDeviceStatus(Device.SYS_NamingIndex)
-            If devstatus = 1 Then
+            If devstatus = Enum_ITF_ETHERNET_NAMING_DEVICE_STATUS.ITF_ETHERNET_NAMING_DEVICE_BUSY Then
                 GoTo ErrorHandler
             End If
 
@@ -939,7 +936,7 @@ ErrorHandler:
                 Application.DoEvents()
             Loop While Info.IsFinished = 0
 
-            If Info.Status = CType(3900, Enum_ITF_ERROR_CODE) Then
+            If Info.Status = Enum_ITF_ETHERNET_ERROR_CODE.ITF_ERROR_ETHERNET_UNKNOWN_CMD Then
                 ' reset required
                 GoTo ErrorHandler
             End If
@@ -1085,9 +1082,6 @@ ErrorHandler:
         Dim FinalLinkerMac(Devices.Count - 1) As Type_ITF_MacAddress
         Dim parts() As String
 
-        Dim pszLinkerMAC(0) As String
-        pszLinkerMAC(0) = ""
-
         RaiseEvent SendLinkerMultiStart(Me)
 
         For i As Integer = 1 To Devices.Count
@@ -1100,8 +1094,8 @@ ErrorHandler:
                 .Adr4 = CInt("&H" + parts(3))
                 .Adr5 = CInt("&H" + parts(4))
                 .Adr6 = CInt("&H" + parts(5))
-                .empty1 = CType(&H0, Byte)
-                .empty2 = CType(&H0, Byte)
+                .empty1 = &H0
+                .empty2 = &H0
             End With
         Next i
 
@@ -1146,7 +1140,7 @@ ErrorHandler:
             RaiseEvent TSKSendBegin(Me, Device, TSKPath)
 
             reason = CType(ReadDeviceStatus(Device.SYS_NamingIndex), Enum_ITF_ERROR_CODE)
-            If CUInt(reason) <> 0 Then
+            If reason <> Enum_ITF_ERROR_CODE.ITF_OK Then
                 GoTo Raising
             End If
 
@@ -1160,7 +1154,7 @@ ErrorHandler:
                     Status = Enum_ITF_ERROR_CODE.ITF_ERROR
                     GoTo Raising
                 End If
-            ElseIf Status = CType(3900, Enum_ITF_ERROR_CODE) Then
+            ElseIf Status = Enum_ITF_ETHERNET_ERROR_CODE.ITF_ERROR_ETHERNET_UNKNOWN_CMD Then
                 ' COME FATO E' gia libera
                 GoTo JumpAtWrite
             Else
@@ -1915,11 +1909,11 @@ ErrorHandler:
         Dim i As Integer, startaddress As Integer
         Dim stcParamHdr As Type_ITF_ParameterHeader, search As Integer
 
-        search = itf_SearchParameter(startaddress, InfoBuffer, (UBound(InfoBuffer) * 4), CInt(Enum_ITF_ETHERNET_NAMING_PARAMETER_CODE.ITF_ETH_NAMING_MAC_ADDRESS))
+        search = itf_SearchParameter(startaddress, InfoBuffer, (UBound(InfoBuffer) * 4), Enum_ITF_ETHERNET_NAMING_PARAMETER_CODE.ITF_ETH_NAMING_MAC_ADDRESS)
 
         If search = 0 Then
             i = CType(startaddress / 4, Integer)
-            If InfoBuffer(i) = CInt(Enum_ITF_ETHERNET_NAMING_PARAMETER_CODE.ITF_ETH_NAMING_MAC_ADDRESS) Then
+            If InfoBuffer(i) = Enum_ITF_ETHERNET_NAMING_PARAMETER_CODE.ITF_ETH_NAMING_MAC_ADDRESS Then
 
 
                 i = CType((startaddress + Len(stcParamHdr)) / 4, Integer)
@@ -1983,11 +1977,11 @@ ErrorHandler:
         Dim stcParamHdr As Type_ITF_ParameterHeader, search As Integer
         Dim i As Integer, startaddress As Integer
 
-        search = itf_SearchParameter(startaddress, InfoBuffer, (UBound(InfoBuffer) * 4), CInt(Enum_ITF_ETHERNET_NAMING_PARAMETER_CODE.ITF_ETH_NAMING_DATE))
+        search = itf_SearchParameter(startaddress, InfoBuffer, (UBound(InfoBuffer) * 4), Enum_ITF_ETHERNET_NAMING_PARAMETER_CODE.ITF_ETH_NAMING_DATE)
         If search = 0 Then
             i = CType(startaddress / 4, Integer)
 
-            If InfoBuffer(i) = CInt(Enum_ITF_ETHERNET_NAMING_PARAMETER_CODE.ITF_ETH_NAMING_DATE) Then
+            If InfoBuffer(i) = Enum_ITF_ETHERNET_NAMING_PARAMETER_CODE.ITF_ETH_NAMING_DATE Then
                 i = CType((startaddress + Len(stcParamHdr)) / 4, Integer)
 
                 DateDevice = CType(RawDeserialize(InfoBuffer, i, DateDevice), Type_ITF_Date)
@@ -2005,11 +1999,11 @@ ErrorHandler:
         Dim stcParamHdr As Type_ITF_ParameterHeader, search As Integer
         Dim i As Integer, startaddress As Integer
 
-        search = itf_SearchParameter(startaddress, InfoBuffer, (UBound(InfoBuffer) * 4), CInt(Enum_ITF_ETHERNET_NAMING_PARAMETER_CODE.ITF_ETH_NAMING_TIME))
+        search = itf_SearchParameter(startaddress, InfoBuffer, (UBound(InfoBuffer) * 4), Enum_ITF_ETHERNET_NAMING_PARAMETER_CODE.ITF_ETH_NAMING_TIME)
         If search = 0 Then
             i = CType(startaddress / 4, Integer)
 
-            If InfoBuffer(i) = CInt(Enum_ITF_ETHERNET_NAMING_PARAMETER_CODE.ITF_ETH_NAMING_TIME) Then
+            If InfoBuffer(i) = Enum_ITF_ETHERNET_NAMING_PARAMETER_CODE.ITF_ETH_NAMING_TIME Then
                 i = CType((startaddress + Len(stcParamHdr)) / 4, Integer)
 
                 TimeDevice = CType(RawDeserialize(InfoBuffer, i, TimeDevice), Type_ITF_Time)
@@ -2504,7 +2498,7 @@ ErrorHandler:
         ' Device_Status; on the second attempt the read is form time saved and works properly   
         Status = itf_ethNamingReadStatus(lngNHandle, DeviceId, DeviceStatus)
 
-        If Status = CType(3900, Enum_ITF_ERROR_CODE) Then
+        If Status = Enum_ITF_ETHERNET_ERROR_CODE.ITF_ERROR_ETHERNET_UNKNOWN_CMD Then
             ' reset required
             state = Enum_ITF_ETHERNET_NAMING_DEVICE_STATUS.ITF_ETHERNET_NAMING_TSK_WRITTEN
 
@@ -2520,7 +2514,6 @@ ErrorHandler:
 
             If DeviceStatus.Status = Enum_ITF_ETHERNET_NAMING_DEVICE_STATUS.ITF_ETHERNET_NAMING_DEVICE_ERROR Then
                 If MsgBox("An error occoured during the execution of the preview command." & vbCrLf & "Continue anyway?", MsgBoxStyle.Exclamation Or MsgBoxStyle.YesNo, "Device Error") = MsgBoxResult.No Then
-                    state = Enum_ITF_ETHERNET_NAMING_DEVICE_STATUS.ITF_ETHERNET_NAMING_DEVICE_BUSY
                     state = Enum_ITF_ETHERNET_NAMING_DEVICE_STATUS.ITF_ETHERNET_NAMING_DEVICE_BUSY
                 End If
             End If
