@@ -228,7 +228,7 @@ Public Class IniEditor
     Private Sub txtValue_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtValue.KeyUp, cmbValues.KeyUp
         ' Moving focus back to the list raises LostFocus, which runs MyValidate and commits the
         ' edit.
-        If ((e.KeyCode = Keys.Enter) Or (e.KeyCode = Keys.Enter)) Then
+        If e.KeyCode = Keys.Enter Then
             lvKeys.Focus()
         End If
     End Sub
@@ -323,7 +323,7 @@ Public Class IniEditor
     End Function
 
     Private Sub lvKeys_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lvKeys.KeyUp
-        If ((e.KeyCode = Keys.Enter) Or (e.KeyCode = Keys.Enter)) Then
+        If e.KeyCode = Keys.Enter Then
             ' Enter on the list opens the editor just as a double-click does.
             lvKeys_DoubleClick(lvKeys, Nothing)
         End If
@@ -400,7 +400,7 @@ Public Class IniEditor
         End Select
     End Sub
 
-    Private Sub ListBox1_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles MyBase.DragEnter, txtText.DragEnter, lvKeys.DragEnter
+    Private Sub IniEditor_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles MyBase.DragEnter, txtText.DragEnter, lvKeys.DragEnter
         If (e.Data.GetDataPresent(DataFormats.FileDrop)) Then
             Dim objFiles As String() = e.Data.GetData(DataFormats.FileDrop)
 
@@ -417,7 +417,7 @@ Public Class IniEditor
         End If
     End Sub
 
-    Private Sub ListBox1_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles MyBase.DragDrop, txtText.DragDrop, lvKeys.DragDrop
+    Private Sub IniEditor_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles MyBase.DragDrop, txtText.DragDrop, lvKeys.DragDrop
         If (e.Data.GetDataPresent(DataFormats.FileDrop)) Then
             Dim objFiles As String() = e.Data.GetData(DataFormats.FileDrop)
             Dim strNewBody As String = ""

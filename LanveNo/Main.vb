@@ -214,7 +214,7 @@ Public Class Main
         cmbNetworkInterface.Width = cmdSettings.Left - 10 - cmbNetworkInterface.Left
     End Sub
 
-    Private Sub SplitContainer1_SplitterMoved(sender As Object, e As SplitterEventArgs) Handles panContainer.SplitterMoved
+    Private Sub panContainer_SplitterMoved(sender As Object, e As SplitterEventArgs) Handles panContainer.SplitterMoved
         panContainer_SizeChanged(sender, Nothing)
     End Sub
 
@@ -1052,8 +1052,8 @@ L0:
         ' Disabled first so the timer acts as a one-shot.
         tmrSendLinker.Enabled = False
 
-        Dim clx As New Collection
-        Dim tds As Ralvinex_Device
+        Dim colDevices As New Collection
+        Dim dev As Ralvinex_Device
 
         Dim prg As Progress = Progress.ProgressbarPanel(objNaming, Me)
 
@@ -1061,13 +1061,13 @@ L0:
         RaiseEvent MultiOperationProgress("Building devices list...", 1)
 
         For Each itm As ListViewItem In lvDevices.SelectedItems
-            tds = itm.Tag
-            clx.Add(tds)
+            dev = itm.Tag
+            colDevices.Add(dev)
         Next
 
         RaiseEvent MultiOperationProgress("Sending devices in linker...", 2)
         ' With nothing selected, nothing is sent, but discovery still runs.
-        If clx.Count > 0 Then objNaming.SendLinkerMulti(clx)
+        If colDevices.Count > 0 Then objNaming.SendLinkerMulti(colDevices)
 
         RaiseEvent MultiOperationProgress("Discoverying...", 3)
         BUTTON_HANDLER(cmdDiscovery, Nothing)
@@ -1265,8 +1265,8 @@ L0:
                             ip.Text = LastIp
 
                             ' The input is accepted only when it equals the normalized text of a
-                            ' 4-field ucIP holding it. SimplifyAddress throws on an empty or
-                            ' non-numeric part.
+                            ' 4-field ucIP holding it. SimplifyAddress gives 0.0.0.0 for an empty
+                            ' or non-numeric part.
                             If LastIp <> SimplifyAddress(ip.Text, ".") Then
                                 If MsgBox("The IP [" & LastIp & "] is invalid, please insert a correct IP!", _
                                 MsgBoxStyle.Critical + MsgBoxStyle.YesNo, "Wrong IP") = MsgBoxResult.No Then GoTo L0
@@ -1298,7 +1298,7 @@ L0:
                         Debug.Print(devprop.Length)
                         Debug.Print(backup.Length)
 
-                        IpArray(3) = CInt(vLastIpComponent)
+                        IpArray(3) = vLastIpComponent
 
                         If ChangeKeyValue(devprop, "IP", Functions.StringArrayToString(IpArray, ".")) Then
 
@@ -1347,7 +1347,7 @@ L0:
         ' The body is split on CR+LF only. A file that uses bare LF line ends arrives as a single
         ' element, so only its first key can match.
         Dim lines() As String = Split(FileBody, vbCrLf)
-        Dim Original As Boolean = False
+        Dim Found As Boolean = False
         For i As Integer = LBound(lines) To UBound(lines)
             Dim el As String = Trim(lines(i))
             Debug.Print("Line [" & i.ToString & "] lenght = " & el.Length.ToString)
@@ -1362,14 +1362,14 @@ L0:
                         Debug.Print("")
                         el = Key & " = " & Value
                         lines(i) = el
-                        Original = True
+                        Found = True
                     End If
                 End If
             End If
         Next
         FileBody = StringArrayToString(lines, vbCrLf)
         Debug.Print(FileBody.Length)
-        Return Original
+        Return Found
     End Function
 
 #End Region
