@@ -6,9 +6,7 @@ Public Module Functions
        ''' False and leaves Body as it was.
        ''' </summary>
        Public Function GetFileSimple(ByVal Path As String, ByRef Body As String) As Boolean
-           Dim TempBody As String()
            Try
-               TempBody = New String() {""}
                If File.Exists(Path) Then
                    Dim file As New StreamReader(Path)
                    Body = file.ReadToEnd
@@ -29,9 +27,7 @@ Public Module Functions
 	''' <param name="Body">Destination string array with the body of the file</param>
 	''' <returns>True o false</returns>
 	Public Function GetFile(ByVal Path As String, ByRef Body() As String) As Boolean
-		Dim TempBody() As String
 		Try
-			TempBody = New String() {""}
 			If File.Exists(Path) Then
 				Dim file As New StreamReader(Path)
 				'--- Splitting the file with CRLF String
@@ -88,7 +84,7 @@ Public Module Functions
        ''' as 1. With a client width of 300 and tags 1 and 2, the columns become 100 and 200.
        ''' </summary>
        Public Sub ResizeHeaders(ByVal List As ListView)
-           Dim SingleIndex As Single = 0
+           Dim Parts As Single = 0
            For Each currColumn As ColumnHeader In List.Columns
                If currColumn.Tag Is Nothing Then
                    currColumn.Tag = 1
@@ -97,11 +93,11 @@ Public Module Functions
                End If
            Next
            For Each currColumn As ColumnHeader In List.Columns
-               SingleIndex += currColumn.Tag
+               Parts += currColumn.Tag
            Next
-           Dim RatHold As Single = CType(List.ClientRectangle.Width, Single) / CType(SingleIndex, Single)
+           Dim PixelsPerPart As Single = List.ClientRectangle.Width / Parts
            For Each currColumn As ColumnHeader In List.Columns
-               currColumn.Width = RatHold * currColumn.Tag
+               currColumn.Width = PixelsPerPart * currColumn.Tag
            Next
        End Sub
        ''' <summary>
@@ -113,7 +109,7 @@ Public Module Functions
            On Error Resume Next
            Dim MyValue As Integer
            MyValue = CType([Enum].Parse(MyEnum.GetType, Value), Integer)
-           Return CInt(MyValue)
+           Return MyValue
        End Function
 
        ''' <summary>
@@ -139,13 +135,10 @@ Public Module Functions
        ''' </summary>
        Public Function StringArrayToString(ByVal InBuffer() As String, Optional ByVal Separator As String = vbCrLf) As String
            Dim i As Integer
-           Dim k As Long
            StringArrayToString = ""
            If InBuffer IsNot Nothing Then
-               k = 0
                For i = LBound(InBuffer) To UBound(InBuffer)
                    StringArrayToString = StringArrayToString & InBuffer(i) & IIf(i <> UBound(InBuffer), Separator, "")
-                   k += InBuffer(i).Length + IIf(i <> UBound(InBuffer), Separator.Length, 0)
                Next i
            Else
                StringArrayToString = ""

@@ -80,7 +80,6 @@ Namespace FileIni
         End Function
         Public Function Open(ByVal Path As String) As Boolean
             Try
-                Dim CurrentSection As String = "", _CurrentSection As IniSection = Nothing
                 colIParameters = New Hashtable
                 colISections = New Hashtable
                 ' Lines are split on CRLF only.
